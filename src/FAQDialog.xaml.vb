@@ -1,0 +1,21 @@
+Imports System.Windows
+
+Partial Public Class CFAQDialog
+    Inherits CWindowBase
+
+    Public Sub New()
+
+        ' This call is required by the designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
+
+    End Sub
+
+    ''' <summary>
+    ''' OK only closes the window; DialogResult is not set.
+    ''' </summary>
+    Private Sub buttenOK_Click(sender As Object, e As RoutedEventArgs) Handles buttenOK.Click
+        Me.Close()
+    End Sub
+End Class

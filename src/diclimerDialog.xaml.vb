@@ -1,0 +1,25 @@
+Imports System.Windows
+
+Partial Public Class CDisclmierDialog
+    Inherits CWindowBase
+
+    Public Sub New()
+
+        ' This call is required by the designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
+
+    End Sub
+
+    Private Sub CDisclmierDialog_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+
+    End Sub
+
+    ''' <summary>
+    ''' OK closes the disclaimer without setting DialogResult.
+    ''' </summary>
+    Private Sub buttenOK_Click(sender As Object, e As RoutedEventArgs) Handles buttenOK.Click
+        Me.Close()
+    End Sub
+End Class
