@@ -17,10 +17,10 @@ Public Class Application
     ''' Invoke blocks until the Background-priority no-op runs, so pending rendering and input are
     ''' processed first; each call also sleeps 10 ms.
     ''' </summary>
-    Public Sub doEvents()
+    Public Sub doEvents() Implements IApplication.doEvents
 
       If System.Windows.Application.Current Is Nothing = False Then
-         System.Windows.Application.Current.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Background, New Threading.ThreadStart(AddressOf Application.doNothing))
+         System.Windows.Application.Current.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Background, New Threading.ThreadStart(AddressOf Application.doNothing))
       End If
 
    End Sub

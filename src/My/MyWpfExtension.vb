@@ -70,15 +70,9 @@ Namespace My
             End Get
         End Property
 
-        ''' <summary>
-        ''' The attribute groups every Window subclass here and names the create and dispose helpers
-        ''' that each window property below calls.
-        ''' </summary>
-        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never),
-         Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")>
+        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)>
         Friend NotInheritable Class MyWindows
 
-            <Global.System.Diagnostics.DebuggerHidden()>
             <Global.System.ThreadStatic()> Private Shared s_WindowBeingCreated As Global.System.Collections.Hashtable
             <Global.System.Diagnostics.DebuggerHidden()>
             Private Shared Function Create__Instance__(Of T As {New, Global.System.Windows.Window})(instance As T) As T
