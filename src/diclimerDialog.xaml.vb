@@ -13,7 +13,7 @@ Partial Public Class CDisclmierDialog
     End Sub
 
     Private Sub CDisclmierDialog_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
-
+        textboxNutzungsbedingungen.Text = System.Text.Encoding.UTF8.GetString(My.Resources.Nutzungsbedingungen)
     End Sub
 
     ''' <summary>
