@@ -71,12 +71,13 @@ Public Class CMainWindow
         '' Handler für die Kommunikation mit SelectLine
         _selectLineHandler = New CSelectLine()
 
-        Me.DataContext = Me
-
         ' The colour brushes must be loaded before any state or drag feedback reads _successColor
-        ' or _errorColor. FindResource throws if a key is missing.
+        ' or _errorColor, and before the bindings first read the drop brushes. FindResource throws
+        ' if a key is missing.
         initResult()
         initDragDrop()
+
+        Me.DataContext = Me
     End Sub
 
     ''' <summary>
@@ -375,6 +376,7 @@ Public Class CMainWindow
 
         raisePropertyChanged(Function() currencyFromQRCode)
         raisePropertyChanged(Function() referenceFromQRCode)
+        raisePropertyChanged(Function() messageFromQRCode)
 
 
     End Sub
@@ -561,6 +563,13 @@ Public Class CMainWindow
         End Get
     End Property
 
+    Private Sub _expand(sender As Object, e As RoutedEventArgs)
+        onExpanderExpandedCommand.Execute(Nothing)
+    End Sub
+
+    Private Sub _collapse(sender As Object, e As RoutedEventArgs)
+        onExpanderCollapsedCommand.Execute(Nothing)
+    End Sub
 #End Region
 
 
