@@ -376,6 +376,8 @@ Public Class CMainWindow
 
         raisePropertyChanged(Function() currencyFromQRCode)
         raisePropertyChanged(Function() referenceFromQRCode)
+        raisePropertyChanged(Function() billingInformationenFromQRCode)
+        raisePropertyChanged(Function() unstructuredMessageFromQRCode)
         raisePropertyChanged(Function() messageFromQRCode)
 
 
