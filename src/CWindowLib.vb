@@ -33,7 +33,10 @@ Public Class CWindowLib
    Public Declare Auto Function SendMessage Lib "user32.dll" (ByVal hWnd As IntPtr, ByVal wMsg As IntPtr, ByVal wParam As IntPtr, ByVal s As String) As IntPtr
    Declare Function FindWindowEx Lib "user32" Alias "FindWindowExA" (ByVal hWndParent As IntPtr, ByVal hWndChildAfter As IntPtr, ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
    Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
-   Declare Function FindWindowEx Lib "user32" Alias "FindWindowExA" (ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
+   ''' <summary>
+   ''' FindWindowEx with no parent and no child to start after: a top-level window by class and title.
+   ''' </summary>
+   Declare Function FindWindowEx Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
 
    Public Delegate Function EnumChildProc(ByVal hWnd As IntPtr, ByVal lParam As IntPtr) As Boolean
    Declare Function EnumChildWindows Lib "user32" (ByVal hWndParent As IntPtr, ByVal lpEnumFunc As EnumChildProc, ByVal lParam As IntPtr) As Boolean
@@ -41,7 +44,7 @@ Public Class CWindowLib
    Declare Function GetClassNameA Lib "user32" (ByVal hWnd As IntPtr, ByVal lpClassName As Text.StringBuilder, ByVal nMaxCount As Integer) As Integer
    Declare Function GetWindowTextA Lib "user32" (ByVal hWnd As IntPtr, ByVal lpString As Text.StringBuilder, ByVal nMaxCount As Integer) As Integer
    Declare Function PostMessage Lib "user32" Alias "PostMessageA" (ByVal hWnd As IntPtr, ByVal Msg As IntPtr,
-                                                                   ByVal wParam As IntPtr, ByRef lParam As IntPtr) As Integer
+                                                                   ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Integer
    Declare Function GetDesktopWindow Lib "user32" () As IntPtr
    Declare Function GetFocus Lib "user32" () As IntPtr
    Declare Function SetParent Lib "user32" (ByVal hWndChild As IntPtr, ByVal hWndNewParent As IntPtr) As IntPtr
@@ -52,7 +55,7 @@ Public Class CWindowLib
    Declare Auto Function GetWindow Lib "user32" (ByVal hwnd As IntPtr, ByVal wCmd As IntPtr) As IntPtr
    Declare Function GetWindowThreadProcessId Lib "user32" (ByVal hwnd As IntPtr, ByRef lpdwProcessId As IntPtr) As IntPtr
    Declare Function GetClassName Lib "User32" Alias "GetClassNameA" (ByVal hwnd As IntPtr, ByVal lpClassName As String, ByVal nMaxCount As IntPtr) As IntPtr
-   Declare Sub keybd_event Lib "user32.dll" (ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwflags As Long, ByVal dwExtraInfo As Long)
+   Declare Sub keybd_event Lib "user32.dll" (ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwflags As Integer, ByVal dwExtraInfo As IntPtr)
 
    ''' <summary>
    ''' The class-name comparison ignores case, and any exception yields False instead of
