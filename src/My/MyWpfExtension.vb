@@ -88,9 +88,14 @@ Namespace My
                     End If
                     ' T is recorded before New T runs. A constructor that reads its own My.Windows
                     ' property then finds the key and gets the InvalidOperationException above
-                    ' instead of recursing.
+                    ' instead of recursing. The key goes again once the constructor has returned
+                    ' or thrown, so a later creation of T is allowed.
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T
+                    Try
+                        Return New T
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return instance
                 End If
