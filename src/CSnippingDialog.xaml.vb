@@ -10,6 +10,8 @@ Public Class CSnippingDialog
     Private _startPoint As Point
     Private _isSelecting As Boolean = False
     Private _screenBmp As System.Drawing.Bitmap
+    ' Device pixels per device-independent unit of the monitor that was captured.
+    Private _scale As Double = 1
     Private _selectedRange As System.Drawing.Bitmap = Nothing
 
     Public ReadOnly Property selectedRange As System.Drawing.Bitmap
@@ -46,6 +48,7 @@ Public Class CSnippingDialog
         Try
             Dim scale As Double = 1
             Dim monitorSize As System.Drawing.Size = CScreenScalingHelper.getCurrentMonitorSize(Me, scale)
+            _scale = scale
             _screenBmp = New System.Drawing.Bitmap(monitorSize.Width, monitorSize.Height)
 
             Using g = System.Drawing.Graphics.FromImage(_screenBmp)
@@ -61,12 +64,17 @@ Public Class CSnippingDialog
                 Dim bmpSrc As BitmapSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
 
                 BackgroundImg.Source = bmpSrc
+                ' The bitmap counts as 96 dpi; sized in device-independent units it covers the
+                ' screen one to one.
+                BackgroundImg.Width = monitorSize.Width / scale
+                BackgroundImg.Height = monitorSize.Height / scale
             Finally
                 DeleteObject(hBitmap)
             End Try
         Catch ex As Exception
-            ' On failure the dialog closes with selectedRange still Nothing.
-            Me.Close()
+            ' On failure the dialog closes as soon as it is shown, with selectedRange still
+            ' Nothing; a window closed before ShowDialog would make ShowDialog throw.
+            AddHandler Me.Loaded, Sub() Me.Close()
         End Try
     End Sub
 
@@ -117,11 +125,12 @@ Public Class CSnippingDialog
                 SelectionRect.Visibility = Visibility.Hidden
 
                 ' Absolute Koordinaten
-                Dim startPt_ As Integer = CInt(Canvas.GetLeft(SelectionRect))
-                Dim startPt_Y As Integer = CInt(Canvas.GetTop(SelectionRect))
+                ' The canvas counts in device-independent units, the screenshot in device pixels.
+                Dim startPt_ As Integer = CInt(Canvas.GetLeft(SelectionRect) * _scale)
+                Dim startPt_Y As Integer = CInt(Canvas.GetTop(SelectionRect) * _scale)
                 ' CInt rounds to nearest, with halves to even, so 10.5 becomes 10.
-                Dim width As Integer = CInt(SelectionRect.Width)
-                Dim height As Integer = CInt(SelectionRect.Height)
+                Dim width As Integer = CInt(SelectionRect.Width * _scale)
+                Dim height As Integer = CInt(SelectionRect.Height * _scale)
 
                 ' Screenshot-Ausschnitt erzeugen
                 If width > 1 AndAlso height > 1 Then
