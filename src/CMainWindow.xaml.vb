@@ -108,19 +108,23 @@ Public Class CMainWindow
 
         Dim _content As CQRContent = Nothing
         For Each _img As System.Drawing.Image In _listImages
-            _content = CQRCodeReader.readQRContentFromImage(CUtils.cropBottomThird(_img))
+            Using _bottomThird = CUtils.cropBottomThird(_img)
+                _content = CQRCodeReader.readQRContentFromImage(_bottomThird)
+            End Using
             If CQRCodeReader.validateQRContent(_content) Then
                 Exit For
             Else
                 _content = Nothing
             End If
         Next
+        _listImages.ForEach(Sub(img) img.Dispose())
 
         processQRContent(_content)
     End Sub
 
     Private Sub processPNGFile(bitmap As System.Drawing.Bitmap)
         Dim _content As CQRContent = CQRCodeReader.readQRContentFromImage(bitmap)
+        bitmap.Dispose()
 
         processQRContent(_content)
     End Sub
@@ -436,6 +440,7 @@ Public Class CMainWindow
                                 CStandardDialogs.showSystemError(Me, ex)
                             End Try
                         End If
+                        _fileDialog.Dispose()
 
                     End Sub,
                     Function(x)

@@ -38,9 +38,9 @@ Partial Public Class CWaitControl
                 Return False
             Else
                 If Me.Visibility = Visibility.Visible Then
-                    Return False
-                Else
                     Return True
+                Else
+                    Return False
                 End If
             End If
         End Get
