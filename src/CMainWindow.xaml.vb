@@ -896,12 +896,14 @@ Public Class CMainWindow
 
                     _ms.Close()
 
-                    ' The attachment itself comes as FileContents; it is saved under its own name in
-                    ' the temp folder, and that file is what the drop reads.
+                    ' The attachment itself comes as FileContents; on the drop it is saved under its
+                    ' own name in the temp folder, and that file is what the drop reads.
                     Dim _tempFile As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetFileName(_fileName))
-                    Using _contents As System.IO.Stream = e.Data.GetData("FileContents"), _out As System.IO.Stream = System.IO.File.Create(_tempFile)
-                        _contents.CopyTo(_out)
-                    End Using
+                    If (e.RoutedEvent Is DragDrop.DropEvent) Then
+                        Using _contents As System.IO.Stream = e.Data.GetData("FileContents"), _out As System.IO.Stream = System.IO.File.Create(_tempFile)
+                            _contents.CopyTo(_out)
+                        End Using
+                    End If
                     _files.Add(_tempFile)
                 End If
 
