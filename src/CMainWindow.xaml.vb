@@ -36,7 +36,7 @@ Public Class CMainWindow
     Private _showInfoCommand As ICommand
     Private _helpCommand As ICommand
     Private _faqCommand As ICommand
-    Private _disclimerCommand As ICommand
+    Private _disclaimerCommand As ICommand
     Private _toggleStickCommand As ICommand
 
 
@@ -717,17 +717,17 @@ Public Class CMainWindow
     End Property
 #End Region
 
-#Region "Disclimer Dialog"
-    Public ReadOnly Property disclimerCommand As ICommand
+#Region "Disclaimer Dialog"
+    Public ReadOnly Property disclaimerCommand As ICommand
         Get
-            If (_disclimerCommand Is Nothing) Then
-                _disclimerCommand = New CRelayCommand(
+            If (_disclaimerCommand Is Nothing) Then
+                _disclaimerCommand = New CRelayCommand(
                     Sub(x)
                         Try
-                            Dim _disclimerDialog = New CDisclmierDialog()
-                            _disclimerDialog.Owner = Me
+                            Dim _disclaimerDialog = New CDisclaimerDialog()
+                            _disclaimerDialog.Owner = Me
 
-                            _disclimerDialog.ShowDialog()
+                            _disclaimerDialog.ShowDialog()
 
                         Catch ex As Exception
                             CStandardDialogs.showSystemError(Me, ex)
@@ -739,10 +739,10 @@ Public Class CMainWindow
                     )
             End If
 
-            DirectCast(_disclimerCommand, CRelayCommand).Title = "Disclimer"
-            DirectCast(_disclimerCommand, CRelayCommand).ToolTip = "Disclimer"
+            DirectCast(_disclaimerCommand, CRelayCommand).Title = "Disclimer"
+            DirectCast(_disclaimerCommand, CRelayCommand).ToolTip = "Disclimer"
 
-            Return _disclimerCommand
+            Return _disclaimerCommand
         End Get
     End Property
 #End Region

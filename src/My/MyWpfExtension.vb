@@ -139,21 +139,21 @@ Namespace My
             ''' Reading creates the dialog on first use and caches it in the field. Later reads
             ''' return the same window until the property is set to Nothing.
             ''' </summary>
-            Public Property CDisclmierDialog() As Global.RalbeRa.CDisclmierDialog
+            Public Property CDisclaimerDialog() As Global.RalbeRa.CDisclaimerDialog
                 Get
-                    m_CDisclmierDialog = Create__Instance__(m_CDisclmierDialog)
-                    Return m_CDisclmierDialog
+                    m_CDisclaimerDialog = Create__Instance__(m_CDisclaimerDialog)
+                    Return m_CDisclaimerDialog
                 End Get
                 Set
                     ' Assigning the cached window back does nothing. Any other non-Nothing value
                     ' is rejected, so the window can only be cleared, never swapped.
-                    If value Is m_CDisclmierDialog Then Exit Property
+                    If value Is m_CDisclaimerDialog Then Exit Property
                     If value IsNot Nothing Then
                         Throw New Global.System.ArgumentException("Property can only be set to Nothing")
                     End If
                     ' After this the field is Nothing, and the next read goes through
                     ' Create__Instance__ again.
-                    Dispose__Instance__(m_CDisclmierDialog)
+                    Dispose__Instance__(m_CDisclaimerDialog)
                 End Set
             End Property
             ''' <summary>
@@ -162,10 +162,10 @@ Namespace My
             ''' </summary>
             <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)>
             <Global.System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Performance", "CA1811:AvoidUncalledPrivateCode")>
-            Public m_CDisclmierDialog As Global.RalbeRa.CDisclmierDialog
+            Public m_CDisclaimerDialog As Global.RalbeRa.CDisclaimerDialog
 
             ''' <summary>
-            ''' Same lazy, per-thread caching and Nothing-only setter as CDisclmierDialog above.
+            ''' Same lazy, per-thread caching and Nothing-only setter as CDisclaimerDialog above.
             ''' </summary>
             Public Property CFAQDialog() As Global.RalbeRa.CFAQDialog
                 Get

@@ -1,6 +1,6 @@
 Imports System.Windows
 
-Partial Public Class CDisclmierDialog
+Partial Public Class CDisclaimerDialog
     Inherits CWindowBase
 
     Public Sub New()
@@ -12,7 +12,7 @@ Partial Public Class CDisclmierDialog
 
     End Sub
 
-    Private Sub CDisclmierDialog_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub CDisclaimerDialog_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         textboxNutzungsbedingungen.Text = System.Text.Encoding.UTF8.GetString(My.Resources.Nutzungsbedingungen)
     End Sub
 
