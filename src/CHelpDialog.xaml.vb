@@ -11,7 +11,7 @@ Public Class CHelpDialog
     ''' <summary>
     ''' DialogResult is never set, so ShowDialog returns False.
     ''' </summary>
-    Private Sub buttenOK_Click(sender As Object, e As RoutedEventArgs) Handles buttenOK.Click
+    Private Sub buttonOK_Click(sender As Object, e As RoutedEventArgs) Handles buttonOK.Click
         Me.Close()
     End Sub
 

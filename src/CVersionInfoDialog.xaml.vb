@@ -12,7 +12,7 @@ Public Class CVersionInfoDialog
             .date = IO.File.GetLastWriteTime(t.Assembly.Location).ToString("dd.MM.yyyy")}).ToList()
     End Sub
 
-    Private Sub buttenOK_Click(sender As Object, e As RoutedEventArgs) Handles buttenOK.Click
+    Private Sub buttonOK_Click(sender As Object, e As RoutedEventArgs) Handles buttonOK.Click
         Me.Close()
     End Sub
 

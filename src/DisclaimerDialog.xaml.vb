@@ -19,7 +19,7 @@ Partial Public Class CDisclaimerDialog
     ''' <summary>
     ''' OK closes the disclaimer without setting DialogResult.
     ''' </summary>
-    Private Sub buttenOK_Click(sender As Object, e As RoutedEventArgs) Handles buttenOK.Click
+    Private Sub buttonOK_Click(sender As Object, e As RoutedEventArgs) Handles buttonOK.Click
         Me.Close()
     End Sub
 End Class

@@ -15,7 +15,7 @@ Partial Public Class CFAQDialog
     ''' <summary>
     ''' OK only closes the window; DialogResult is not set.
     ''' </summary>
-    Private Sub buttenOK_Click(sender As Object, e As RoutedEventArgs) Handles buttenOK.Click
+    Private Sub buttonOK_Click(sender As Object, e As RoutedEventArgs) Handles buttonOK.Click
         Me.Close()
     End Sub
 End Class
