@@ -26,7 +26,7 @@ Public Class CMainWindow
 
     '' Definition der Commands
     Private _selectPDFCommand As ICommand
-    Private _tackeScreenShotCommand As ICommand
+    Private _takeScreenShotCommand As ICommand
     Private _snippCommand As ICommand
     Private _expanderExpanded As Boolean = False
     Private _onExpanderExpandedCommand As ICommand
@@ -40,7 +40,7 @@ Public Class CMainWindow
     Private _toggleStickCommand As ICommand
 
 
-    Private _dropTextBursh As SolidColorBrush
+    Private _dropTextBrush As SolidColorBrush
     Private _dropBackgroundBrush As SolidColorBrush
     Private _dropBorderBrush As SolidColorBrush
 
@@ -456,10 +456,10 @@ Public Class CMainWindow
         End Get
     End Property
 
-    Public ReadOnly Property tackeScreenShotCommand As ICommand
+    Public ReadOnly Property takeScreenShotCommand As ICommand
         Get
-            If (_tackeScreenShotCommand Is Nothing) Then
-                _tackeScreenShotCommand = New CRelayCommand(
+            If (_takeScreenShotCommand Is Nothing) Then
+                _takeScreenShotCommand = New CRelayCommand(
                     Sub(x)
                         Try
                             ' Here the wait control is shown before the result is cleared, unlike
@@ -479,10 +479,10 @@ Public Class CMainWindow
                 )
             End If
 
-            DirectCast(_tackeScreenShotCommand, CRelayCommand).Title = "Von Bildschirm kopieren"
-            DirectCast(_tackeScreenShotCommand, CRelayCommand).ToolTip = "Von Bildschirm kopieren"
+            DirectCast(_takeScreenShotCommand, CRelayCommand).Title = "Von Bildschirm kopieren"
+            DirectCast(_takeScreenShotCommand, CRelayCommand).ToolTip = "Von Bildschirm kopieren"
 
-            Return _tackeScreenShotCommand
+            Return _takeScreenShotCommand
         End Get
 
     End Property
@@ -781,7 +781,7 @@ Public Class CMainWindow
 
 #Region "Behandlung PDF durch Drag_Drop"
     Private Sub initDragDrop()
-        _dropTextBursh = FindResource("scbDropTextBursh")
+        _dropTextBrush = FindResource("scbDropTextBrush")
         _dropBackgroundBrush = FindResource("scbDropBackground")
         _dropBorderBrush = FindResource("scbDropBorder")
     End Sub
@@ -930,10 +930,10 @@ Public Class CMainWindow
 
     Public Property dropTextBrush() As SolidColorBrush
         Get
-            Return _dropTextBursh
+            Return _dropTextBrush
         End Get
         Set(ByVal value As SolidColorBrush)
-            _dropTextBursh = value
+            _dropTextBrush = value
             raisePropertyChanged(Function() dropTextBrush)
         End Set
     End Property
