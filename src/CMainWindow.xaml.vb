@@ -524,7 +524,7 @@ Public Class CMainWindow
 #End Region
 
 
-#Region "command Exapnd/Collapse"
+#Region "command Expand/Collapse"
     Public ReadOnly Property onExpanderExpandedCommand As ICommand
         Get
             If (_onExpanderExpandedCommand Is Nothing) Then

@@ -26,25 +26,25 @@ Public Class CMessageBox
         Me.DialogResult = False
     End Sub
 
-    Public Shared Function Show(ByVal owner As CWindowBase, ByVal messge As String, ByVal title As String) As Boolean
-        Return CMessageBox.Show(owner, messge, title, MessageBoxButtons.OK, MessageBoxIcon.None)
+    Public Shared Function Show(ByVal owner As CWindowBase, ByVal message As String, ByVal title As String) As Boolean
+        Return CMessageBox.Show(owner, message, title, MessageBoxButtons.OK, MessageBoxIcon.None)
     End Function
 
-    Public Shared Function Show(ByVal owner As CWindowBase, ByVal messge As String, ByVal title As String, ByVal buttons As MessageBoxButtons) As Boolean
-        Return CMessageBox.Show(owner, messge, title, buttons, MessageBoxIcon.None)
+    Public Shared Function Show(ByVal owner As CWindowBase, ByVal message As String, ByVal title As String, ByVal buttons As MessageBoxButtons) As Boolean
+        Return CMessageBox.Show(owner, message, title, buttons, MessageBoxIcon.None)
     End Function
 
     ''' <summary>
     ''' Returns True only for OK or Yes. MessageBoxButtons values other than OK, OKCancel, YesNo and
     ''' YesNoCancel show no button.
     ''' </summary>
-    Public Shared Function Show(ByVal owner As CWindowBase, ByVal messge As String, ByVal title As String, ByVal buttons As MessageBoxButtons, ByVal icon As MessageBoxIcon) As Boolean
+    Public Shared Function Show(ByVal owner As CWindowBase, ByVal message As String, ByVal title As String, ByVal buttons As MessageBoxButtons, ByVal icon As MessageBoxIcon) As Boolean
         Dim messageBox As CMessageBox = New CMessageBox()
         messageBox.Title = title
-        messageBox.textblockText.Text = messge
+        messageBox.textblockText.Text = message
         messageBox.Owner = owner
         ' A null message counts as empty here, so the height check cannot throw.
-        messageBox.Height = getWindowHeight(If(messge, ""))
+        messageBox.Height = getWindowHeight(If(message, ""))
         If (buttons = MessageBoxButtons.OK Or buttons = MessageBoxButtons.OKCancel) Then
             messageBox.buttonOK.Visibility = Visibility.Visible
         End If
@@ -82,12 +82,12 @@ Public Class CMessageBox
     ''' <summary>
     ''' Always an OK button with the help icon. The picture column keeps its 60 width.
     ''' </summary>
-    Public Shared Function showHelp(ByVal owner As CWindowBase, ByVal messge As String, ByVal title As String) As Boolean
+    Public Shared Function showHelp(ByVal owner As CWindowBase, ByVal message As String, ByVal title As String) As Boolean
         Dim messageBox As CMessageBox = New CMessageBox()
         messageBox.Title = title
-        messageBox.textblockText.Text = messge
+        messageBox.textblockText.Text = message
         messageBox.Owner = owner
-        messageBox.Height = getWindowHeight(If(messge, ""))
+        messageBox.Height = getWindowHeight(If(message, ""))
         messageBox.buttonOK.Visibility = Visibility.Visible
         messageBox.imageHelp.Visibility = Visibility.Visible
         Return If(messageBox.ShowDialog(), True, False)

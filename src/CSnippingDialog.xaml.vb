@@ -126,8 +126,8 @@ Public Class CSnippingDialog
 
                 ' Absolute Koordinaten
                 ' The canvas counts in device-independent units, the screenshot in device pixels.
-                Dim startPt_ As Integer = CInt(Canvas.GetLeft(SelectionRect) * _scale)
-                Dim startPt_Y As Integer = CInt(Canvas.GetTop(SelectionRect) * _scale)
+                Dim startPtX As Integer = CInt(Canvas.GetLeft(SelectionRect) * _scale)
+                Dim startPtY As Integer = CInt(Canvas.GetTop(SelectionRect) * _scale)
                 ' CInt rounds to nearest, with halves to even, so 10.5 becomes 10.
                 Dim width As Integer = CInt(SelectionRect.Width * _scale)
                 Dim height As Integer = CInt(SelectionRect.Height * _scale)
@@ -140,7 +140,7 @@ Public Class CSnippingDialog
                     Try
                         Dim result As System.Drawing.Bitmap = New System.Drawing.Bitmap(width, height)
                         Using g = System.Drawing.Graphics.FromImage(result)
-                            g.DrawImage(_screenBmp, New System.Drawing.RectangleF(0, 0, width, height), New System.Drawing.RectangleF(startPt_, startPt_Y, width, height), System.Drawing.GraphicsUnit.Pixel)
+                            g.DrawImage(_screenBmp, New System.Drawing.RectangleF(0, 0, width, height), New System.Drawing.RectangleF(startPtX, startPtY, width, height), System.Drawing.GraphicsUnit.Pixel)
                         End Using
 
                         Dim hBitmap As IntPtr = result.GetHbitmap()
