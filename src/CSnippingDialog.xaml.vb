@@ -46,9 +46,7 @@ Public Class CSnippingDialog
 
     Private Sub CaptureScreen()
         Try
-            Dim scale As Double = 1
-            Dim monitorSize As System.Drawing.Size = CScreenScalingHelper.getCurrentMonitorSize(Me, scale)
-            _scale = scale
+            Dim monitorSize As System.Drawing.Size = CScreenScalingHelper.getCurrentMonitorSize(Me, _scale)
             _screenBmp = New System.Drawing.Bitmap(monitorSize.Width, monitorSize.Height)
 
             Using g = System.Drawing.Graphics.FromImage(_screenBmp)
@@ -66,8 +64,8 @@ Public Class CSnippingDialog
                 BackgroundImg.Source = bmpSrc
                 ' The bitmap counts as 96 dpi; sized in device-independent units it covers the
                 ' screen one to one.
-                BackgroundImg.Width = monitorSize.Width / scale
-                BackgroundImg.Height = monitorSize.Height / scale
+                BackgroundImg.Width = monitorSize.Width / _scale
+                BackgroundImg.Height = monitorSize.Height / _scale
             Finally
                 DeleteObject(hBitmap)
             End Try
