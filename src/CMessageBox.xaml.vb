@@ -26,11 +26,11 @@ Public Class CMessageBox
         Me.DialogResult = False
     End Sub
 
-    Public Shared Function Show(ByVal owner As CWindowBase, ByVal message As String, ByVal title As String) As Boolean
+    Public Shared Shadows Function Show(ByVal owner As CWindowBase, ByVal message As String, ByVal title As String) As Boolean
         Return CMessageBox.Show(owner, message, title, MessageBoxButtons.OK, MessageBoxIcon.None)
     End Function
 
-    Public Shared Function Show(ByVal owner As CWindowBase, ByVal message As String, ByVal title As String, ByVal buttons As MessageBoxButtons) As Boolean
+    Public Shared Shadows Function Show(ByVal owner As CWindowBase, ByVal message As String, ByVal title As String, ByVal buttons As MessageBoxButtons) As Boolean
         Return CMessageBox.Show(owner, message, title, buttons, MessageBoxIcon.None)
     End Function
 
@@ -38,7 +38,7 @@ Public Class CMessageBox
     ''' Returns True only for OK or Yes. MessageBoxButtons values other than OK, OKCancel, YesNo and
     ''' YesNoCancel show no button.
     ''' </summary>
-    Public Shared Function Show(ByVal owner As CWindowBase, ByVal message As String, ByVal title As String, ByVal buttons As MessageBoxButtons, ByVal icon As MessageBoxIcon) As Boolean
+    Public Shared Shadows Function Show(ByVal owner As CWindowBase, ByVal message As String, ByVal title As String, ByVal buttons As MessageBoxButtons, ByVal icon As MessageBoxIcon) As Boolean
         Dim messageBox As CMessageBox = New CMessageBox()
         messageBox.Title = title
         messageBox.textblockText.Text = message
